@@ -146,9 +146,30 @@ Public Class LogTexts
     End Sub
 
     Public Sub SaveAs(ByVal FilePath As String, Optional ByVal Append As Boolean = False)
+        ' Each entry takes a line for its title, its status and its headline flag, then one for the
+        ' length of its content and the content itself, so line breaks in it read back unchanged.
+        Using SW As New IO.StreamWriter(FilePath, Append)
+            For Each LT As LogText In mCol
+                Dim Content As String = If(LT.Content, "")
+                SW.WriteLine(LT.Title)
+                SW.WriteLine(LT.Status)
+                SW.WriteLine(LT.Headlined)
+                SW.WriteLine(Content.Length)
+                SW.WriteLine(Content)
+            Next
+        End Using
     End Sub
 
     Public Sub OpenFrom(ByVal FilePath As String)
+        Using SR As New IO.StreamReader(FilePath)
+            Do Until SR.EndOfStream
+                Dim LT As LogText = Add(SR.ReadLine, SR.ReadLine, CBool(SR.ReadLine))
+                Dim Content(CInt(SR.ReadLine) - 1) As Char
+                SR.ReadBlock(Content, 0, Content.Length)
+                LT.Content = New String(Content)
+                SR.ReadLine()
+            Loop
+        End Using
     End Sub
 End Class
 

@@ -73,5 +73,8 @@ Friend Class frmLogTexts
     End Sub
 
     Private Sub cmdSave_Click(sender As System.Object, e As System.EventArgs) Handles cmdSave.Click
+        Using SFD As New SaveFileDialog
+            If SFD.ShowDialog(Me) = DialogResult.OK Then mLogTexts.SaveAs(SFD.FileName)
+        End Using
     End Sub
 End Class

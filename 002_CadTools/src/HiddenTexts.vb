@@ -1,0 +1,60 @@
+' The plug-in's own texts, which its code keeps hidden from a reader. Nothing here decodes them:
+' each of these gives empty text, and the jobs that need one stop where they need it.
+Namespace Global.ResourceStrings
+    Public NotInheritable Class StringTable
+        Public Shared ReadOnly Property GetText14 As String = ""
+        Public Shared ReadOnly Property GetText21 As String = ""
+        Public Shared ReadOnly Property GetText27 As String = ""
+        Public Shared ReadOnly Property GetText28 As String = ""
+        Public Shared ReadOnly Property GetText29 As String = ""
+        Public Shared ReadOnly Property GetText30 As String = ""
+        Public Shared ReadOnly Property GetText31 As String = ""
+        Public Shared ReadOnly Property GetText32 As String = ""
+        Public Shared ReadOnly Property GetText33 As String = ""
+        Public Shared ReadOnly Property GetText34 As String = ""
+        Public Shared ReadOnly Property GetText35 As String = ""
+        Public Shared ReadOnly Property GetText36 As String = ""
+        Public Shared ReadOnly Property GetText37 As String = ""
+        Public Shared ReadOnly Property GetText38 As String = ""
+        Public Shared ReadOnly Property GetText39 As String = ""
+        Public Shared ReadOnly Property GetText40 As String = ""
+        Public Shared ReadOnly Property GetText41 As String = ""
+        Public Shared ReadOnly Property GetText42 As String = ""
+        Public Shared ReadOnly Property GetText43 As String = ""
+        Public Shared ReadOnly Property GetText44 As String = ""
+        Public Shared ReadOnly Property GetText45 As String = ""
+        Public Shared ReadOnly Property GetText46 As String = ""
+        Public Shared ReadOnly Property GetText47 As String = ""
+        Public Shared ReadOnly Property GetText48 As String = ""
+        Public Shared ReadOnly Property GetText49 As String = ""
+        Public Shared ReadOnly Property GetText50 As String = ""
+        Public Shared ReadOnly Property GetText51 As String = ""
+        Public Shared ReadOnly Property GetText52 As String = ""
+        Public Shared ReadOnly Property GetText53 As String = ""
+        Public Shared ReadOnly Property GetText54 As String = ""
+        Public Shared ReadOnly Property GetText55 As String = ""
+        Public Shared ReadOnly Property GetText56 As String = ""
+        Public Shared ReadOnly Property GetText57 As String = ""
+        Public Shared ReadOnly Property GetText58 As String = ""
+        Public Shared ReadOnly Property GetText59 As String = ""
+        Public Shared ReadOnly Property GetText60 As String = ""
+        Public Shared ReadOnly Property GetText61 As String = ""
+        Public Shared ReadOnly Property GetText62 As String = ""
+        Public Shared ReadOnly Property GetText63 As String = ""
+        Public Shared ReadOnly Property GetText64 As String = ""
+        Public Shared ReadOnly Property GetText65 As String = ""
+        Public Shared ReadOnly Property GetText66 As String = ""
+        Public Shared ReadOnly Property GetText67 As String = ""
+        Public Shared ReadOnly Property GetText68 As String = ""
+        Public Shared ReadOnly Property GetText69 As String = ""
+        Public Shared ReadOnly Property GetText70 As String = ""
+        Public Shared ReadOnly Property GetText71 As String = ""
+    End Class
+End Namespace
+
+Namespace Localization
+    Public NotInheritable Class RasterImageCropTexts
+        Public Shared ReadOnly WarnAutoCADPerfMode1001 As String = ""
+        Public Shared ReadOnly WarnAutoCADPerfMode2006 As String = ""
+    End Class
+End Namespace
