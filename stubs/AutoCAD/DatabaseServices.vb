@@ -11,7 +11,6 @@ Namespace DatabaseServices
 
     Public Enum XrefStatus
         NotAnXref
-        Resolved
     End Enum
 
     ''' <summary>Points at an object of a drawing; the null id points at none.</summary>
@@ -235,11 +234,9 @@ Namespace DatabaseServices
     End Class
 
     Public Structure DBDictionaryEntry
-        Public ReadOnly Property Key As String
         Public ReadOnly Property Value As ObjectId
 
-        Friend Sub New(ByVal key As String, ByVal value As ObjectId)
-            Me.Key = key
+        Friend Sub New(ByVal value As ObjectId)
             Me.Value = value
         End Sub
     End Structure
@@ -261,7 +258,7 @@ Namespace DatabaseServices
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of DBDictionaryEntry) Implements IEnumerable(Of DBDictionaryEntry).GetEnumerator
-            Return Entries.Select(Function(entry) New DBDictionaryEntry(entry.Key, entry.Value)).ToList().GetEnumerator()
+            Return Entries.Select(Function(entry) New DBDictionaryEntry(entry.Value)).ToList().GetEnumerator()
         End Function
 
         Private Function GetObjectEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -270,11 +267,9 @@ Namespace DatabaseServices
     End Class
 
     Public Class IdPair
-        Public ReadOnly Property Key As ObjectId
         Public ReadOnly Property Value As ObjectId
 
-        Friend Sub New(ByVal key As ObjectId, ByVal value As ObjectId)
-            Me.Key = key
+        Friend Sub New(ByVal value As ObjectId)
             Me.Value = value
         End Sub
     End Class
@@ -335,7 +330,7 @@ Namespace DatabaseServices
         Public Sub DeepCloneObjects(ByVal ids As ObjectIdCollection, ByVal ownerId As ObjectId, ByVal mapping As IdMapping, ByVal deferTranslation As Boolean)
             For Each id As ObjectId In ids
                 Dim copy As Entity = CType(id.Target.Copy(), Entity)
-                mapping.Pairs(id.Target) = New IdPair(id, CType(ownerId.Target, BlockTableRecord).AppendEntity(copy))
+                mapping.Pairs(id.Target) = New IdPair(CType(ownerId.Target, BlockTableRecord).AppendEntity(copy))
             Next
         End Sub
     End Class
