@@ -29,7 +29,7 @@ Public Class Commons1
         ' visible until the caller hides or disposes it.
         If ni Is Nothing Then ni = New NotifyIcon
         ni.Icon = Drawing.SystemIcons.Information
-        ni.BalloonTipIcon = ToolTipIcon.Error
+        ni.BalloonTipIcon = ToolTipIcon.Info
         ni.BalloonTipTitle = Title
         ni.BalloonTipText = Message
         ni.Visible = True
@@ -46,8 +46,8 @@ Public Class Commons1
     Public Shared Function CombineImage(ByVal Image1 As Image, ByVal Image2 As Image) As Image
         If IamActivated = False Then : Return Nothing
         Else
-            Dim BM As New Bitmap(Image1.Width, Image1.Height)
-            Dim BM1 As New Bitmap(Image2.Width, Image2.Height)
+            Dim BM As Bitmap
+            Dim BM1 As Bitmap
             ' The overlay is drawn into Image1 itself, which is also the returned object.
             BM = Image1
             BM1 = Image2
@@ -142,7 +142,9 @@ Public Class LogTexts
     Public Sub Show(Optional ByVal NewTitle As String = "", Optional ByVal EnableSaveAs As Boolean = False)
         If Commons1.IamActivated = False Then Return
         ' The activation check above keeps DisplayForm from returning Nothing here.
-        DisplayForm(NewTitle, EnableSaveAs).ShowDialog()
+        Using LF As Form = DisplayForm(NewTitle, EnableSaveAs)
+            LF.ShowDialog()
+        End Using
     End Sub
 
     Public Sub SaveAs(ByVal FilePath As String, Optional ByVal Append As Boolean = False)

@@ -112,7 +112,7 @@ Partial Class frmLogTexts
         'cmdSave
         '
         Me.cmdSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.cmdSave.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.cmdSave.DialogResult = System.Windows.Forms.DialogResult.None
         Me.cmdSave.Location = New System.Drawing.Point(691, 493)
         Me.cmdSave.Name = "cmdSave"
         Me.cmdSave.Size = New System.Drawing.Size(82, 25)

@@ -5,6 +5,8 @@ Friend Class frmLogTexts
     Public Sub Init(ByVal iLogTexts As LogTexts, Optional ByVal EnableSaveAs As Boolean = False)
         mLogTexts = iLogTexts
         cmdSave.Visible = EnableSaveAs
+        cmdTxUp.Visible = True
+        cmdTxDown.Visible = True
         txLog.Text = ""
         mTBX = New TextboxX(txLog, Nothing, 3)
         ' With one entry or none, the list is hidden and the text box takes its place; with none

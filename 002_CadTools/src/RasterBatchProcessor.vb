@@ -129,6 +129,7 @@ Public Shared Sub OpenNextDrawing()
 
 			If (acDoc.Name = name_drawing) Then
 				currentBatch.documentWasOpen = True
+				Exit For
 			End If
 		Next
 
@@ -475,6 +476,7 @@ End Sub
 
 Private Shared Sub ProcessNextRasterDef()
 	Dim rasterd As RasterImageDef
+	Dim rasterFileName As String = ""
 	Dim isFinished As Boolean = False
 
 
@@ -487,6 +489,7 @@ Private Shared Sub ProcessNextRasterDef()
 		Using trans
 			Dim RasterDefIt As ObjectId = currentBatch.rasterDefIds(currentBatch.rasterDefIndex)
 			rasterd = DirectCast(trans.GetObject(RasterDefIt, OpenMode.ForRead), RasterImageDef)
+			rasterFileName = rasterd.ActiveFileName
 			Dim riL As List(Of ObjectId) = currentBatch.rasterRefGroups(currentBatch.rasterDefIndex)
 
 			' The index moves on before any command is queued. RunConversion then compares
@@ -531,7 +534,7 @@ conti:
 			' logs and skips any reference paired with a null id.
 			ThisDocument.SendStringToExecute(StringTable.GetText37(), True, False, True)
 		Else
-			CadHelpers.LogMessage(StringTable.GetText56() + rasterd.ActiveFileName, False)
+			CadHelpers.LogMessage(StringTable.GetText56() + rasterFileName, False)
 
 			Dim str As String = StringTable.GetText57()
 			str += StringTable.GetText58()
@@ -603,6 +606,7 @@ Private Shared Sub CopyImageToClipboard(ByVal rasterd As RasterImageDef, ByVal r
 
 	'Move image to clipboard
 	System.Windows.Forms.Clipboard.SetImage(pictureB.Image)
+	pictureB.Dispose()
 
 End Sub
 
@@ -692,7 +696,10 @@ Private Shared Sub RotateImage(ByVal rotatePictureBox As System.Windows.Forms.Pi
 	ReDim Preserve corner(2)
 
 	graphi.DrawImage(bmp, corner)
+	graphi.Dispose()
+	bmp.Dispose()
 
+	rotatePictureBox.Image.Dispose()
 	rotatePictureBox.Image = newbmp
 
 End Sub
@@ -785,9 +792,12 @@ Private Shared Sub ReplaceRastersWithOle()
 				trtr += 1
 			Next
 		Catch ex As System.Exception
+			CadHelpers.LogMessage(StringTable.GetText71() + ex.Message, True)
 		End Try
 		Try
 			For Each rid2 As ObjectId In currentBatch.rasterDefIds
+				' A def stays while any of its references is still a raster image, skipped or failed.
+				If currentBatch.rasterRefGroups.Where(Function(refs, i) currentBatch.rasterDefIds(i) = rid2).Any(Function(refs) refs.Exists(Function(r) Not r.IsErased)) Then Continue For
 				Dim tmp As RasterImageDef = DirectCast(trans.GetObject(rid2, OpenMode.ForWrite), RasterImageDef)
 				tmp.Unload(True)
 				rid.Remove(rid2)
@@ -879,7 +889,6 @@ Private Shared Sub ReplaceRasterWithOle(ByVal e As RasterImage, ByVal ad As Acad
 
 			'Make sure layers match
 			Oleobj.LayerId = e.LayerId
-			e.UpgradeOpen()
 
 			'Delete the cursed RasterImage Stuff
 

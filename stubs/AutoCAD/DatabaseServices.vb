@@ -22,6 +22,12 @@ Namespace DatabaseServices
             Me.Target = target
         End Sub
 
+        Public ReadOnly Property IsErased As Boolean
+            Get
+                Return Target IsNot Nothing AndAlso Target.IsErased
+            End Get
+        End Property
+
         Public Shared Operator =(ByVal a As ObjectId, ByVal b As ObjectId) As Boolean
             Return a.Target Is b.Target
         End Operator
