@@ -1,7 +1,7 @@
 Imports Ookii.Dialogs
 
 Public Class Commons1
-#Region "CometA"
+#Region "Activation"
     Friend Shared IamActivated As Boolean
 
     Public Shared Sub Activate(ByVal Password As String)
@@ -11,7 +11,7 @@ Public Class Commons1
 
 #End Region
 
-#Region "CometB"
+#Region "Dialogs and helpers"
     Public Shared Function OokiiBrowseFolder(ByVal presetPath As String) As String
         Dim OokiiFSD As New VistaFolderBrowserDialog
         ' A preset path the dialog rejects is ignored and the dialog opens without it.
@@ -83,7 +83,7 @@ Public Class Commons1
 
 #End Region
 
-#Region "CometC"
+#Region "Log texts"
     Public Const LogTextSectionBreak As String = vbNewLine & "--------------------------" & vbNewLine
 #End Region
 
@@ -108,16 +108,13 @@ Public Class LogTexts
     End Function
 
     Public Function Count() As Integer
-        Dim i As Integer = mCol.Count
-        Return i
+        Return mCol.Count
     End Function
 
     Default Public ReadOnly Property Item(ByVal index As Integer) As LogText
         Get
             ' Collection is 1-based, so index 0 reads the first entry.
-            Dim i As Integer = index + 1
-            Dim tmpLogText As LogText = mCol.Item(i)
-            Return tmpLogText
+            Return mCol.Item(index + 1)
         End Get
     End Property
 
@@ -198,7 +195,7 @@ Public Class LogText
     Public Sub AddSectionBreak()
         ' The appended text contains LogTextSectionBreak, so the viewer's Up and Down buttons stop
         ' at it.
-        mContent += vbNewLine & vbNewLine & "--------------------------" & vbNewLine
+        mContent += vbNewLine & Commons1.LogTextSectionBreak
     End Sub
 
     Public Sub AddContent(ByVal NewText As String, Optional ByVal AddTime As Boolean = False)

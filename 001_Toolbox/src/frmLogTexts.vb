@@ -26,7 +26,7 @@ Friend Class frmLogTexts
                 Dim Rec As LogText = mLogTexts.Item(0)
                 ' The header lines use the current column captions and are added only when the
                 ' entry has a title.
-                If Rec.Title <> "" Then txLog.Text = lvLogs.Columns(0).Text & ":" & Rec.Title & vbNewLine & lvLogs.Columns(1).Text & ":" & Rec.Status & vbNewLine & "--------------------------" & vbNewLine
+                If Rec.Title <> "" Then txLog.Text = lvLogs.Columns(0).Text & ":" & Rec.Title & vbNewLine & lvLogs.Columns(1).Text & ":" & Rec.Status & Commons1.LogTextSectionBreak
                 txLog.Text += Rec.Content
             End If
         Else

@@ -134,8 +134,7 @@ Module CadHelpers
             For Each obj In paperLayout.GetViewports
                 Dim id As ObjectId
                 If obj Is Nothing Then
-                    Dim emptyId As ObjectId = Nothing
-                    id = emptyId
+                    id = Nothing
                 Else
                     id = obj
                 End If
@@ -144,7 +143,7 @@ Module CadHelpers
 
                 ' Only viewports owned by this layout's block are kept, and the first such one is
                 ' skipped, so the layout's own paper-space viewport is left out of the result.
-                If CType(vp, Entity).BlockId = paperLayout.BlockTableRecordId Then
+                If vp.BlockId = paperLayout.BlockTableRecordId Then
                     If firstFound Then
                         result.Add(vp)
                     Else
