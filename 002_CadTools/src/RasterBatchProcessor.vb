@@ -228,24 +228,23 @@ Private Shared Sub FixViewports(ByVal ad As AcadDrawing)
 	Dim height As Double
 
 	Dim lo As Layout
-	Dim ty As Transaction = ad.Transaction
-	Dim la As List(Of String) = New List(Of String)()
+	Dim trans As Transaction = ad.Transaction
+	Dim messages As List(Of String) = New List(Of String)()
 
 	For Each kvp As DBDictionaryEntry In ad.Layouts(OpenMode.ForRead)
 		Dim id As ObjectId = kvp.Value
-		lo = DirectCast(ty.GetObject(id, OpenMode.ForRead), Layout)
+		lo = DirectCast(trans.GetObject(id, OpenMode.ForRead), Layout)
 
 		If (lo.LayoutName <> StringTable.GetText45()) Then
-			Dim outerViewport As Viewport = Nothing
-			Dim vp2 As List(Of Viewport) = CadHelpers.GetLayoutViewports(lo, ad)
+			Dim viewports As List(Of Viewport) = CadHelpers.GetLayoutViewports(lo, ad)
 			Dim btr As BlockTableRecord
 			Dim br As BlockReference
 			Dim photo As BlockReference = Nothing
-			btr = DirectCast(ty.GetObject(lo.BlockTableRecordId, OpenMode.ForRead), BlockTableRecord)
+			btr = DirectCast(trans.GetObject(lo.BlockTableRecordId, OpenMode.ForRead), BlockTableRecord)
 
 
 			For Each objid As ObjectId In btr
-				br = TryCast(ty.GetObject(objid, OpenMode.ForRead), BlockReference)
+				br = TryCast(trans.GetObject(objid, OpenMode.ForRead), BlockReference)
 				If Not (br Is Nothing) Then
 
 					' References without geometric extents throw here and are skipped.
@@ -267,24 +266,23 @@ Private Shared Sub FixViewports(ByVal ad As AcadDrawing)
 
 				Dim ext As Extents3d
 
-				Dim ex2 As Extents3d?
+				Dim layerExtents As Extents3d?
 
 				For Each name As String In layerNames
-					ex2 = CadHelpers.GetLayerExtents(photo, ad, name)
-					If ex2.HasValue Then
+					layerExtents = CadHelpers.GetLayerExtents(photo, ad, name)
+					If layerExtents.HasValue Then
 						Exit For
 					End If
 				Next
 				' If none of the layers has extents, the list is emptied so no viewport in this
 				' layout is resized.
-				If Not (ex2.HasValue) Then
-					vp2.Clear()
+				If Not (layerExtents.HasValue) Then
+					viewports.Clear()
 				Else
-					ext = ex2.Value
+					ext = layerExtents.Value
 				End If
 
-				For Each vp1 As Viewport In vp2
-					outerViewport = vp1
+				For Each outerViewport As Viewport In viewports
 
 
 
@@ -314,7 +312,7 @@ Private Shared Sub FixViewports(ByVal ad As AcadDrawing)
 						Dim curViewCenter As Point2d
 
 						Dim dif As Vector3d = outerViewport.CenterPoint.GetVectorTo(center)
-						Dim curScale As String = outerViewport.CustomScale
+						Dim curScale As Double = outerViewport.CustomScale
 						' A paper-space shift of the viewport centre is converted to model units
 						' so the visible content stays put. Example: a shift of 5 at CustomScale
 						' 0.5 moves ViewCenter by 10.
@@ -335,7 +333,7 @@ Private Shared Sub FixViewports(ByVal ad As AcadDrawing)
 
 					Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
-						la.Add(StringTable.GetText46() + height.ToString() + StringTable.GetText47() + width.ToString() + StringTable.GetText48() + ex.Message)
+						messages.Add(StringTable.GetText46() + height.ToString() + StringTable.GetText47() + width.ToString() + StringTable.GetText48() + ex.Message)
 
 					End Try
 
@@ -346,8 +344,8 @@ Private Shared Sub FixViewports(ByVal ad As AcadDrawing)
 	Next
 
 
-	If (la.Count > 0) Then
-		CadHelpers.AppendMessages(la)
+	If (messages.Count > 0) Then
+		CadHelpers.AppendMessages(messages)
 	End If
 End Sub
 
@@ -357,12 +355,12 @@ Private Shared Sub CollectRasterImages()
 		currentBatch.ResetState()
 		currentBatch.rasterDefIndex = 0
 
-		Dim ridt As ObjectId = RasterImageDef.GetImageDictionary(ThisDatabase)
-		If ridt = ObjectId.Null Then
+		Dim dictId As ObjectId = RasterImageDef.GetImageDictionary(ThisDatabase)
+		If dictId = ObjectId.Null Then
 			ThisEditor.WriteMessage(StringTable.GetText49())
 			GoTo cleanup
 		End If
-		Dim rid As DBDictionary = TryCast(trans.GetObject(ridt, OpenMode.ForRead), DBDictionary)
+		Dim rid As DBDictionary = TryCast(trans.GetObject(dictId, OpenMode.ForRead), DBDictionary)
 		For Each de As DBDictionaryEntry In rid
 			Dim ri As RasterImageDef = TryCast(trans.GetObject(de.Value, OpenMode.ForWrite), RasterImageDef)
 			' Defs whose image file is missing are never collected, so their references stay as
@@ -378,19 +376,19 @@ Private Shared Sub CollectRasterImages()
 			'Get their position & information.
 			Dim acad As AcadDrawing = New AcadDrawing(ThisDatabase, trans)
 			'Create List which will hold the raster images we need
-			Dim curSpaceRaster As BlockTableRecord
+			Dim blockRecord As BlockTableRecord
 			Dim blkRasterRefColl As List(Of RasterImage) = New List(Of RasterImage)()
 			For Each blk As ObjectId In acad.Blocks(OpenMode.ForRead)
 				'open current blocks
-				curSpaceRaster = DirectCast(trans.GetObject(blk, OpenMode.ForRead), BlockTableRecord)
+				blockRecord = DirectCast(trans.GetObject(blk, OpenMode.ForRead), BlockTableRecord)
 				'make sure our current block record isn't an XRef
-				If Not curSpaceRaster.Name.StartsWith(StringTable.GetText50()) AndAlso curSpaceRaster.XrefStatus = Autodesk.AutoCAD.DatabaseServices.XrefStatus.NotAnXref Then
+				If Not blockRecord.Name.StartsWith(StringTable.GetText50()) AndAlso blockRecord.XrefStatus = Autodesk.AutoCAD.DatabaseServices.XrefStatus.NotAnXref Then
 					' get all raster images in the current Block Record
-					For Each id As ObjectId In curSpaceRaster
-						Dim brRef As RasterImage = TryCast(TryCast(trans.GetObject(id, OpenMode.ForRead), Entity), RasterImage)
+					For Each id As ObjectId In blockRecord
+						Dim raster As RasterImage = TryCast(trans.GetObject(id, OpenMode.ForRead), RasterImage)
 						'add raster image to list
-						If Not (brRef Is Nothing) Then
-							blkRasterRefColl.Add(brRef)
+						If Not (raster Is Nothing) Then
+							blkRasterRefColl.Add(raster)
 						End If
 					Next
 				End If
@@ -399,10 +397,10 @@ Private Shared Sub CollectRasterImages()
 			'Criteria: rotation equal to 0, X scale equal to Y scale, and a positive Z axis orientation
 
 			'List of raster image defs that have to be handled individually
-			Dim li As List(Of ObjectId) = New List(Of ObjectId)()
+			Dim individualDefIds As List(Of ObjectId) = New List(Of ObjectId)()
 			'This is List of each raster image that we have to handle individually afterwards. 
 			Dim rasterToHandleIndi As List(Of List(Of ObjectId)) = New List(Of List(Of ObjectId))()
-			Dim li2 As List(Of ObjectId) = New List(Of ObjectId)()
+			Dim singleRef As List(Of ObjectId) = New List(Of ObjectId)()
 			'Check every raster image if it fullfills the criteria
 			'Dont fullfill criteria = needs to be handled individually
 			For Each riid As ObjectId In currentBatch.rasterDefIds
@@ -429,10 +427,10 @@ Private Shared Sub CollectRasterImages()
 						'Mark the ri def to be handled individually as well, so we just add these :
 						CadHelpers.LogMessage(StringTable.GetText21(), False)
 						CadHelpers.LogMessage(StringTable.GetText51(), False)
-						li.Add(riid)
-						li2 = New List(Of ObjectId)()
-						li2.Add(ri.Id)
-						rasterToHandleIndi.Add(li2)
+						individualDefIds.Add(riid)
+						singleRef = New List(Of ObjectId)()
+						singleRef.Add(ri.Id)
+						rasterToHandleIndi.Add(singleRef)
 					End If
 
 				Next
@@ -442,13 +440,13 @@ Private Shared Sub CollectRasterImages()
 			Next
 
 
-			If li.Count > 0 Then
+			If individualDefIds.Count > 0 Then
 				'Now we start handling the individual ones which dont fulfill our criteria
-				currentBatch.rasterDefIds.AddRange(li.ToArray())
+				currentBatch.rasterDefIds.AddRange(individualDefIds)
 				' rasterDefIds and rasterRefGroups stay parallel by index, and a def id can
 				' repeat. Example: def A has refs r1 and r2 that meet the criteria and a rotated
 				' r3. That gives ids [A, A] and groups [[r1, r2], [r3]].
-				currentBatch.rasterRefGroups.AddRange(rasterToHandleIndi.ToArray())
+				currentBatch.rasterRefGroups.AddRange(rasterToHandleIndi)
 				GoTo handleSingle
 			End If
 		Else
@@ -487,8 +485,8 @@ Private Shared Sub ProcessNextRasterDef()
 	Else
 		Dim trans As Transaction = NewTrans(Nothing)
 		Using trans
-			Dim RasterDefIt As ObjectId = currentBatch.rasterDefIds(currentBatch.rasterDefIndex)
-			rasterd = DirectCast(trans.GetObject(RasterDefIt, OpenMode.ForRead), RasterImageDef)
+			Dim rasterDefId As ObjectId = currentBatch.rasterDefIds(currentBatch.rasterDefIndex)
+			rasterd = DirectCast(trans.GetObject(rasterDefId, OpenMode.ForRead), RasterImageDef)
 			rasterFileName = rasterd.ActiveFileName
 			Dim riL As List(Of ObjectId) = currentBatch.rasterRefGroups(currentBatch.rasterDefIndex)
 
@@ -621,14 +619,14 @@ Private Shared Sub RotateImage(ByVal rotatePictureBox As System.Windows.Forms.Pi
 	Dim corner() As Point = New Point() {New Point(0, 0), New Point(CInt(imgWidth), 0), New Point(0, CInt(imgHeight)), New Point(CInt(imgWidth), CInt(imgHeight))}
 
 	'suppose that rotation takes place around the middle of the picture
-	Dim mian As Single = imgWidth / 2
-	Dim mez As Single = imgHeight / 2
+	Dim halfWidth As Single = imgWidth / 2
+	Dim halfHeight As Single = imgHeight / 2
 
 	'move origin of coordinate from top left to mid of image
 	Dim k As Long = 0
 	Do Until k > 3
-		corner(k).X -= mian
-		corner(k).Y -= mez
+		corner(k).X -= halfWidth
+		corner(k).Y -= halfHeight
 		k += 1
 	Loop
 
@@ -712,14 +710,14 @@ Private Shared Sub CaptureInsertedOle()
 	Dim acad As AcadDrawing = New AcadDrawing(ThisDatabase(), trans)
 	Using trans
 
-		Dim cspaceId As ObjectId
+		Dim lastId As ObjectId
 		Dim block As BlockTableRecord = acad.CurSpace(OpenMode.ForRead)
 		For Each id As ObjectId In block
-			cspaceId = id
+			lastId = id
 		Next
 		' The last entity in the current space is taken as the object just inserted. If it is not
 		' an Ole2Frame, a null id is recorded so the index alignment holds.
-		Dim ole As Ole2Frame = TryCast(trans.GetObject(cspaceId, OpenMode.ForRead), Ole2Frame)
+		Dim ole As Ole2Frame = TryCast(trans.GetObject(lastId, OpenMode.ForRead), Ole2Frame)
 		If ole Is Nothing Then
 			currentBatch.oleIds.Add(New ObjectId())
 		Else
@@ -739,81 +737,81 @@ Private Shared Sub ReplaceRastersWithOle()
 	Using trans
 
 		'Set layer to unlock
-		Dim llyre As LayerTable = acad.Layers(OpenMode.ForRead)
-		Dim llyrId As ObjectId = llyre(CStr(Autodesk.AutoCAD.ApplicationServices.Core.Application.GetSystemVariable(StringTable.GetText64())))
-		Dim llyre2 As LayerTableRecord = DirectCast(trans.GetObject(llyrId, OpenMode.ForWrite), LayerTableRecord)
+		Dim layers As LayerTable = acad.Layers(OpenMode.ForRead)
+		Dim curLayerId As ObjectId = layers(CStr(Autodesk.AutoCAD.ApplicationServices.Core.Application.GetSystemVariable(StringTable.GetText64())))
+		Dim curLayer As LayerTableRecord = DirectCast(trans.GetObject(curLayerId, OpenMode.ForWrite), LayerTableRecord)
 
-		Dim lock As Boolean = llyre2.IsLocked
+		Dim curLayerLocked As Boolean = curLayer.IsLocked
 		' The original lock state is put back before commit.
-		llyre2.IsLocked = False
+		curLayer.IsLocked = False
 
-		Dim id As ObjectId = RasterImageDef.GetImageDictionary(ThisDatabase)
-		Dim rid As DBDictionary = TryCast(trans.GetObject(id, OpenMode.ForWrite), DBDictionary)
+		Dim dictId As ObjectId = RasterImageDef.GetImageDictionary(ThisDatabase)
+		Dim rid As DBDictionary = TryCast(trans.GetObject(dictId, OpenMode.ForWrite), DBDictionary)
 
 		Dim count As Int32 = currentBatch.rasterDefIds.Count
 		CadHelpers.LogMessage(CStr(count) + StringTable.GetText65(), False)
 
 		Dim ri As RasterImageDef
 		Dim OleId As ObjectId
-		Dim trtr As Int32 = 0
-		Dim listrtr As List(Of ObjectId)
-		Dim brRef As RasterImage
+		Dim defIndex As Int32 = 0
+		Dim refIds As List(Of ObjectId)
+		Dim raster As RasterImage
 
 
 		' An exception stops all remaining replacements, but def removal and template erasing
 		' below still run.
 		Try
-			For Each id2 As ObjectId In currentBatch.rasterDefIds
+			For Each defId As ObjectId In currentBatch.rasterDefIds
 				'We need the index of each
-				ri = DirectCast(trans.GetObject(id2, OpenMode.ForWrite), RasterImageDef)
-				OleId = currentBatch.oleIds(trtr)
-				listrtr = currentBatch.rasterRefGroups(trtr)
+				ri = DirectCast(trans.GetObject(defId, OpenMode.ForWrite), RasterImageDef)
+				OleId = currentBatch.oleIds(defIndex)
+				refIds = currentBatch.rasterRefGroups(defIndex)
 
-				count = listrtr.Count
+				count = refIds.Count
 				CadHelpers.LogMessage(CStr(count) + StringTable.GetText66(), False)
 
-				For Each riid As ObjectId In listrtr
-					brRef = TryCast(trans.GetObject(riid, OpenMode.ForRead), RasterImage)
-					Dim layre As LayerTable = acad.Layers(OpenMode.ForRead)
-					Dim lyrId As ObjectId = layre(brRef.Layer)
-					Dim lyrRd As LayerTableRecord = DirectCast(trans.GetObject(lyrId, OpenMode.ForWrite), LayerTableRecord)
+				For Each riid As ObjectId In refIds
+					raster = TryCast(trans.GetObject(riid, OpenMode.ForRead), RasterImage)
+					Dim rasterLayers As LayerTable = acad.Layers(OpenMode.ForRead)
+					Dim rasterLayerId As ObjectId = rasterLayers(raster.Layer)
+					Dim rasterLayer As LayerTableRecord = DirectCast(trans.GetObject(rasterLayerId, OpenMode.ForWrite), LayerTableRecord)
 					' A locked layer is unlocked only for the replacement and then locked again.
-					If lyrRd.IsLocked = True Then
-						lyrRd.IsLocked = False
-						ReplaceRasterWithOle(brRef, acad, OleId)
-						lyrRd.IsLocked = True
+					If rasterLayer.IsLocked = True Then
+						rasterLayer.IsLocked = False
+						ReplaceRasterWithOle(raster, acad, OleId)
+						rasterLayer.IsLocked = True
 					Else
-						ReplaceRasterWithOle(brRef, acad, OleId)
+						ReplaceRasterWithOle(raster, acad, OleId)
 					End If
 
 				Next
 
 
-				trtr += 1
+				defIndex += 1
 			Next
 		Catch ex As System.Exception
 			CadHelpers.LogMessage(StringTable.GetText71() + ex.Message, True)
 		End Try
 		Try
-			For Each rid2 As ObjectId In currentBatch.rasterDefIds
+			For Each defId As ObjectId In currentBatch.rasterDefIds
 				' A def stays while any of its references is still a raster image, skipped or failed.
-				If currentBatch.rasterRefGroups.Where(Function(refs, i) currentBatch.rasterDefIds(i) = rid2).Any(Function(refs) refs.Exists(Function(r) Not r.IsErased)) Then Continue For
-				Dim tmp As RasterImageDef = DirectCast(trans.GetObject(rid2, OpenMode.ForWrite), RasterImageDef)
-				tmp.Unload(True)
-				rid.Remove(rid2)
+				If currentBatch.rasterRefGroups.Where(Function(refs, i) currentBatch.rasterDefIds(i) = defId).Any(Function(refs) refs.Exists(Function(r) Not r.IsErased)) Then Continue For
+				Dim rasterDef As RasterImageDef = DirectCast(trans.GetObject(defId, OpenMode.ForWrite), RasterImageDef)
+				rasterDef.Unload(True)
+				rid.Remove(defId)
 			Next
 		Catch ex As System.Exception
 		End Try
-		For Each iid As ObjectId In currentBatch.oleIds
-			If iid <> ObjectId.Null Then
+		For Each templateId As ObjectId In currentBatch.oleIds
+			If templateId <> ObjectId.Null Then
 				' Templates are erased only after every clone has been placed.
-				Dim Olio2 As DBObject = DirectCast(trans.GetObject(iid, OpenMode.ForWrite), Ole2Frame)
-				Olio2.Erase()
+				Dim oleTemplate As Ole2Frame = DirectCast(trans.GetObject(templateId, OpenMode.ForWrite), Ole2Frame)
+				oleTemplate.Erase()
 			End If
 		Next
 
-		If lock = True Then
-			llyre2.IsLocked = True
+		If curLayerLocked = True Then
+			curLayer.IsLocked = True
 		End If
 
 		CadHelpers.LogMessage(StringTable.GetText67(), False)
@@ -840,64 +838,64 @@ End Sub
 ''' The raster is erased only after its clone is placed. On failure the raster stays and the message
 ''' is logged.
 ''' </summary>
-Private Shared Sub ReplaceRasterWithOle(ByVal e As RasterImage, ByVal ad As AcadDrawing, ByVal oleobjid As ObjectId)
+Private Shared Sub ReplaceRasterWithOle(ByVal raster As RasterImage, ByVal ad As AcadDrawing, ByVal templateId As ObjectId)
 
-	e.UpgradeOpen()
+	raster.UpgradeOpen()
 
-	Dim id As RasterImageDef = TryCast(ad.Transaction.GetObject(e.ImageDefId, OpenMode.ForRead), RasterImageDef)
+	Dim rasterDef As RasterImageDef = TryCast(ad.Transaction.GetObject(raster.ImageDefId, OpenMode.ForRead), RasterImageDef)
 
-	Dim OleobjIdColle As ObjectIdCollection = New ObjectIdCollection()
+	Dim templateIds As ObjectIdCollection = New ObjectIdCollection()
 
 	Dim idMapping As IdMapping = New IdMapping()
 	Try
-		If oleobjid = New ObjectId() Then
+		If templateId = New ObjectId() Then
 			CadHelpers.LogMessage(StringTable.GetText69(), False)
 		Else
-			OleobjIdColle.Add(oleobjid)
+			templateIds.Add(templateId)
 			' The template OLE is cloned into the raster's owning block, so references inside
 			' blocks get their own copy there.
-			ad.Database.DeepCloneObjects(OleobjIdColle, e.BlockId, idMapping, False)
+			ad.Database.DeepCloneObjects(templateIds, raster.BlockId, idMapping, False)
 
-			Dim idPair As IdPair = idMapping(oleobjid)
+			Dim idPair As IdPair = idMapping(templateId)
 			Dim CloneId As ObjectId = idPair.Value
 
-			Dim Oleobj As Ole2Frame = DirectCast(ad.Transaction.GetObject(CloneId, OpenMode.ForWrite), Ole2Frame)
+			Dim clone As Ole2Frame = DirectCast(ad.Transaction.GetObject(CloneId, OpenMode.ForWrite), Ole2Frame)
 
 			'Now do what ever you want to do with the OLE
-			Oleobj.WcsHeight = e.Height
-			Oleobj.WcsWidth = e.Width
+			clone.WcsHeight = raster.Height
+			clone.WcsWidth = raster.Width
 
-			Dim tlpoint As Point3d
-			Dim brrefext As Point3d
-			Dim objext As Point3d
-			Dim trpoint As Point3d
-			Dim objext3d As Extents3d = e.GeometricExtents()
+			Dim lowerLeft As Point3d
+			Dim upperRight As Point3d
+			Dim lowerRight As Point3d
+			Dim upperLeft As Point3d
+			Dim extents As Extents3d = raster.GeometricExtents()
 
 
-			tlpoint = objext3d.MinPoint
-			brrefext = objext3d.MaxPoint
-			trpoint = New Point3d(tlpoint.X, brrefext.Y, 0)
-			objext = New Point3d(brrefext.X, tlpoint.Y, 0)
+			lowerLeft = extents.MinPoint
+			upperRight = extents.MaxPoint
+			upperLeft = New Point3d(lowerLeft.X, upperRight.Y, 0)
+			lowerRight = New Point3d(upperRight.X, lowerLeft.Y, 0)
 
 			' The argument order is upper-left (minX,maxY), upper-right (max), lower-left (min),
 			' lower-right (maxX,minY), so the frame covers the raster's extents. For a rotated
 			' raster those extents match the bounding-box canvas built by RotateImage.
-			Dim OleFrameRect As Rectangle3d = New Rectangle3d(trpoint, brrefext, tlpoint, objext)
+			Dim OleFrameRect As Rectangle3d = New Rectangle3d(upperLeft, upperRight, lowerLeft, lowerRight)
 
 
-			Oleobj.Position3d = OleFrameRect
+			clone.Position3d = OleFrameRect
 
 			'Make sure layers match
-			Oleobj.LayerId = e.LayerId
+			clone.LayerId = raster.LayerId
 
 			'Delete the cursed RasterImage Stuff
 
-			e.Erase()
+			raster.Erase()
 
 			CadHelpers.LogMessage(StringTable.GetText70(), False)
 		End If
-	Catch e1 As System.Exception
-		CadHelpers.LogMessage(StringTable.GetText71() + e1.Message, False)
+	Catch ex As System.Exception
+		CadHelpers.LogMessage(StringTable.GetText71() + ex.Message, False)
 	End Try
 
 End Sub
