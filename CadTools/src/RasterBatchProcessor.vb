@@ -772,8 +772,7 @@ Private Shared Sub ReplaceRastersWithOle()
 
 				For Each riid As ObjectId In refIds
 					raster = TryCast(trans.GetObject(riid, OpenMode.ForRead), RasterImage)
-					Dim rasterLayers As LayerTable = acad.Layers(OpenMode.ForRead)
-					Dim rasterLayerId As ObjectId = rasterLayers(raster.Layer)
+					Dim rasterLayerId As ObjectId = layers(raster.Layer)
 					Dim rasterLayer As LayerTableRecord = DirectCast(trans.GetObject(rasterLayerId, OpenMode.ForWrite), LayerTableRecord)
 					' A locked layer is unlocked only for the replacement and then locked again.
 					If rasterLayer.IsLocked = True Then
